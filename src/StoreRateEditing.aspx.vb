@@ -264,7 +264,7 @@ Partial Class PharmacyStore_StoreRateEditing
         If Not String.IsNullOrEmpty(filter) Then
             For Each m As Match In Regex.Matches(text, Regex.Escape(filter), RegexOptions.IgnoreCase)
                 sb.Append(HttpUtility.HtmlEncode(text.Substring(pos, m.Index - pos)))
-                sb.Append("<span style='color:red'>").Append(HttpUtility.HtmlEncode(filter)).Append("</span>")
+                sb.Append("<span style='color:red'>").Append(HttpUtility.HtmlEncode(m.Value)).Append("</span>")
                 pos = m.Index + m.Length
             Next
         End If
