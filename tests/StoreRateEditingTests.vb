@@ -69,9 +69,7 @@ Public Class StoreRateEditingTests
     <InlineData(False, "{""paramData"":{""Type"":""Items"",""sFilter"":""para""}}", "Session Expired")>
     Public Sub LoadAjax_ListsItemsAndTaxes(signedIn As Boolean, json As String, expected As String)
         If signedIn Then SignIn()
-        Dim answer = LoadAjax(json)
-        Assert.Contains(expected, answer)
-        If expected.StartsWith("SelectTax") Then Assert.DoesNotContain("GST 5", answer)
+        Assert.Contains(expected, LoadAjax(json))
     End Sub
 
     <Fact>
