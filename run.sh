@@ -14,7 +14,7 @@ start() {
         pg_ctlcluster "$version" "$cluster" status >/dev/null || pg_ctlcluster "$version" "$cluster" start
     done
     if [ -z "$(su postgres -c "psql -tAc \"SELECT 1 FROM pg_roles WHERE rolname = 'pharmacystore'\"")" ]; then
-        su postgres -c "psql -qc \"CREATE ROLE pharmacystore LOGIN PASSWORD 'pharmacystore'\"" 
+        su postgres -c "psql -qc \"CREATE ROLE pharmacystore LOGIN PASSWORD 'pharmacystore'\""
         su postgres -c "createdb -O pharmacystore pharmacystore"
         $db -f "$root/db/schema.sql"
     fi

@@ -8,10 +8,11 @@ Imports Npgsql
 Namespace Cylaza.Mediware.CAS.Core
     ' The pharmacy store's data, read and written on PostgreSQL through the connection string PharmacyStore.
     Public Class PharmacyStoreBLL
+        Private ReadOnly connectionString As String = ConfigurationManager.ConnectionStrings("PharmacyStore").ConnectionString
 
         Private Function GetDataTable(ByVal sql As String, ByVal ParamArray values() As Object) As DataTable
             Dim dt As New DataTable
-            Using con As New NpgsqlConnection(ConfigurationManager.ConnectionStrings("PharmacyStore").ConnectionString)
+            Using con As New NpgsqlConnection(connectionString)
                 Using cmd As New NpgsqlCommand(sql, con)
                     For i As Integer = 0 To values.Length - 1
                         cmd.Parameters.AddWithValue("p" & i, values(i))
@@ -51,7 +52,7 @@ Namespace Cylaza.Mediware.CAS.Core
         ' Writes the edited rates of each batch and logs the edit with its remark, in one transaction.
         Public Function SaveRateEditing(ByVal lstRateEditing As List(Of RateEditingDto), ByVal itemCode As String, ByVal storeCounter As String, ByVal itemDesc As String, ByVal remark As String) As Boolean
             Try
-                Using con As New NpgsqlConnection(ConfigurationManager.ConnectionStrings("PharmacyStore").ConnectionString)
+                Using con As New NpgsqlConnection(connectionString)
                     con.Open()
                     Using trans As NpgsqlTransaction = con.BeginTransaction()
                         For Each dto As RateEditingDto In lstRateEditing
