@@ -188,6 +188,7 @@ Partial Class PharmacyStore_StoreRateEditing
         Catch err As Exception
             Dim _genFun As New GenFunction
             _genFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & err.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl(), err, "", "")
+            _genFun.RunScript(Me, "ShowError('Error','There is an Error')", False)
         End Try
     End Sub
 
