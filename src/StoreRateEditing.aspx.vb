@@ -47,9 +47,9 @@ Partial Class PharmacyStore_StoreRateEditing
     Protected Sub btSave_Click(sender As Object, e As EventArgs) Handles btSave.Click
 
         Dim objPharmacyStoreBLL As New PharmacyStoreBLL
-        Dim rateMpr As Decimal
+        Dim rateMrp As Decimal
         Dim lstRateEditing As New List(Of RateEditingDto)
-        Dim dtMinMAxRate As New DataTable
+        Dim dtMinMaxRate As New DataTable
         Dim rateUnit As Decimal
         Dim isDate As Boolean
         Dim i As Integer
@@ -59,49 +59,49 @@ Partial Class PharmacyStore_StoreRateEditing
                 With Me.rptRateEditing
                     For i = 0 To Me.rptRateEditing.Items.Count - 1
                         If CType(.Items(i).FindControl("txtMrp"), HtmlInputText).Value.Trim.Length = 0 Then
-                            rateMpr = 0
+                            rateMrp = 0
                         Else
-                            rateMpr = CType(.Items(i).FindControl("txtMrp"), HtmlInputText).Value
+                            rateMrp = CType(.Items(i).FindControl("txtMrp"), HtmlInputText).Value
                         End If
                         If CType(.Items(i).FindControl("txtRate"), HtmlInputText).Value.Trim.Length = 0 Then
                             rateUnit = 0
                         Else
                             rateUnit = CType(.Items(i).FindControl("txtRate"), HtmlInputText).Value
                         End If
-                        dtMinMAxRate = objPharmacyStoreBLL.GetMinMaxRateForRateEditing(hidItemCode.Value.Trim, Session("StoreCounter"))
-                        If IsNothing(dtMinMAxRate) = False And dtMinMAxRate.Rows.Count > 0 Then
-                            If dtMinMAxRate.Rows(0)("ITN_PURMINRATE") > 0 And dtMinMAxRate.Rows(0)("ITN_PURMAXRATE") > 0 Then
-                                If rateUnit < dtMinMAxRate.Rows(0)("ITN_PURMINRATE") Or rateUnit > dtMinMAxRate.Rows(0)("ITN_PURMAXRATE") Then
-                                    _genFun.RunScript(Me, "ShowError('Warning','Pur Rate(Batch No. -" & CType(.Items(i).FindControl("lblBatchNo"), Label).Text & ") must be between " & dtMinMAxRate.Rows(0)("ITN_PURMINRATE") & " and " & dtMinMAxRate.Rows(0)("ITN_PURMAXRATE") & "')", False)
+                        dtMinMaxRate = objPharmacyStoreBLL.GetMinMaxRateForRateEditing(hidItemCode.Value.Trim, Session("StoreCounter"))
+                        If IsNothing(dtMinMaxRate) = False And dtMinMaxRate.Rows.Count > 0 Then
+                            If dtMinMaxRate.Rows(0)("ITN_PURMINRATE") > 0 And dtMinMaxRate.Rows(0)("ITN_PURMAXRATE") > 0 Then
+                                If rateUnit < dtMinMaxRate.Rows(0)("ITN_PURMINRATE") Or rateUnit > dtMinMaxRate.Rows(0)("ITN_PURMAXRATE") Then
+                                    _genFun.RunScript(Me, "ShowError('Warning','Pur Rate(Batch No. -" & CType(.Items(i).FindControl("lblBatchNo"), Label).Text & ") must be between " & dtMinMaxRate.Rows(0)("ITN_PURMINRATE") & " and " & dtMinMaxRate.Rows(0)("ITN_PURMAXRATE") & "')", False)
                                     Exit Sub
                                 End If
-                            ElseIf dtMinMAxRate.Rows(0)("ITN_PURMINRATE") > 0 Then
-                                If rateUnit < dtMinMAxRate.Rows(0)("ITN_PURMINRATE") Then
-                                    _genFun.RunScript(Me, "ShowError('Warning','Pur Rate(Batch No-" & CType(.Items(i).FindControl("lblBatchNo"), Label).Text & ") must be greater than " & dtMinMAxRate.Rows(0)("ITN_PURMINRATE") & "')", False)
+                            ElseIf dtMinMaxRate.Rows(0)("ITN_PURMINRATE") > 0 Then
+                                If rateUnit < dtMinMaxRate.Rows(0)("ITN_PURMINRATE") Then
+                                    _genFun.RunScript(Me, "ShowError('Warning','Pur Rate(Batch No-" & CType(.Items(i).FindControl("lblBatchNo"), Label).Text & ") must be greater than " & dtMinMaxRate.Rows(0)("ITN_PURMINRATE") & "')", False)
                                     Exit Sub
                                 End If
-                            ElseIf dtMinMAxRate.Rows(0)("ITN_PURMAXRATE") > 0 Then
-                                If rateUnit > dtMinMAxRate.Rows(0)("ITN_PURMAXRATE") Then
-                                    _genFun.RunScript(Me, "ShowError('Warning','Pur Rate(Batch No-" & CType(.Items(i).FindControl("lblBatchNo"), Label).Text & ") must be less than " & dtMinMAxRate.Rows(0)("ITN_PURMAXRATE") & "')", False)
+                            ElseIf dtMinMaxRate.Rows(0)("ITN_PURMAXRATE") > 0 Then
+                                If rateUnit > dtMinMaxRate.Rows(0)("ITN_PURMAXRATE") Then
+                                    _genFun.RunScript(Me, "ShowError('Warning','Pur Rate(Batch No-" & CType(.Items(i).FindControl("lblBatchNo"), Label).Text & ") must be less than " & dtMinMaxRate.Rows(0)("ITN_PURMAXRATE") & "')", False)
                                     Exit Sub
                                 End If
                             End If
                             'end of pur rate
 
                             'mrp rate
-                            If dtMinMAxRate.Rows(0)("ITN_MRPMINRATE") > 0 And dtMinMAxRate.Rows(0)("ITN_MRPMAXRATE") > 0 Then
-                                If rateMpr < dtMinMAxRate.Rows(0)("ITN_MRPMINRATE") Or rateMpr > dtMinMAxRate.Rows(0)("ITN_MRPMAXRATE") Then
-                                    _genFun.RunScript(Me, "ShowError('Warning','MRP(Batch No-" & CType(.Items(i).FindControl("lblBatchNo"), Label).Text & ") must be between " & dtMinMAxRate.Rows(0)("ITN_MRPMINRATE") & " and " & dtMinMAxRate.Rows(0)("ITN_MRPMAXRATE") & "')", False)
+                            If dtMinMaxRate.Rows(0)("ITN_MRPMINRATE") > 0 And dtMinMaxRate.Rows(0)("ITN_MRPMAXRATE") > 0 Then
+                                If rateMrp < dtMinMaxRate.Rows(0)("ITN_MRPMINRATE") Or rateMrp > dtMinMaxRate.Rows(0)("ITN_MRPMAXRATE") Then
+                                    _genFun.RunScript(Me, "ShowError('Warning','MRP(Batch No-" & CType(.Items(i).FindControl("lblBatchNo"), Label).Text & ") must be between " & dtMinMaxRate.Rows(0)("ITN_MRPMINRATE") & " and " & dtMinMaxRate.Rows(0)("ITN_MRPMAXRATE") & "')", False)
                                     Exit Sub
                                 End If
-                            ElseIf dtMinMAxRate.Rows(0)("ITN_MRPMINRATE") > 0 Then
-                                If rateMpr < dtMinMAxRate.Rows(0)("ITN_MRPMINRATE") Then
-                                    _genFun.RunScript(Me, "ShowError('Warning','Selling rate(Batch No-" & CType(.Items(i).FindControl("lblBatchNo"), Label).Text & ") must be greater than " & dtMinMAxRate.Rows(0)("ITN_MRPMINRATE") & "')", False)
+                            ElseIf dtMinMaxRate.Rows(0)("ITN_MRPMINRATE") > 0 Then
+                                If rateMrp < dtMinMaxRate.Rows(0)("ITN_MRPMINRATE") Then
+                                    _genFun.RunScript(Me, "ShowError('Warning','Selling rate(Batch No-" & CType(.Items(i).FindControl("lblBatchNo"), Label).Text & ") must be greater than " & dtMinMaxRate.Rows(0)("ITN_MRPMINRATE") & "')", False)
                                     Exit Sub
                                 End If
-                            ElseIf dtMinMAxRate.Rows(0)("ITN_MRPMAXRATE") > 0 Then
-                                If rateMpr > dtMinMAxRate.Rows(0)("ITN_MRPMAXRATE") Then
-                                    _genFun.RunScript(Me, "ShowError('Warning','Selling rate(Batch No-" & CType(.Items(i).FindControl("lblBatchNo"), Label).Text & ") must be less than " & dtMinMAxRate.Rows(0)("ITN_MRPMAXRATE") & "')", False)
+                            ElseIf dtMinMaxRate.Rows(0)("ITN_MRPMAXRATE") > 0 Then
+                                If rateMrp > dtMinMaxRate.Rows(0)("ITN_MRPMAXRATE") Then
+                                    _genFun.RunScript(Me, "ShowError('Warning','Selling rate(Batch No-" & CType(.Items(i).FindControl("lblBatchNo"), Label).Text & ") must be less than " & dtMinMaxRate.Rows(0)("ITN_MRPMAXRATE") & "')", False)
                                     Exit Sub
                                 End If
                             End If
@@ -117,7 +117,7 @@ Partial Class PharmacyStore_StoreRateEditing
                             Exit Sub
                         End If
 
-                        If Double.Parse(rateMpr) < Double.Parse(rateUnit) And hidMRPLessStk.Value = "N" Then
+                        If Double.Parse(rateMrp) < Double.Parse(rateUnit) And hidMRPLessStk.Value = "N" Then
                             _genFun.RunScript(Me, "ShowError('Warning','Selling rate(Batch No-" & CType(.Items(i).FindControl("lblBatchNo"), Label).Text & ") should be greater than purchase rate')", False)
                             CType(.Items(i).FindControl("txtMrp"), HtmlInputText).Focus()
                             Exit Sub
@@ -150,7 +150,7 @@ Partial Class PharmacyStore_StoreRateEditing
                         objRateEditingDto.PurRate = Convert.ToDouble(rateUnit)
 
                         objRateEditingDto.MrpType = CType(.Items(i).FindControl("ddlMrpUnit"), DropDownList).SelectedValue
-                        objRateEditingDto.Mrp = Convert.ToDouble(rateMpr)
+                        objRateEditingDto.Mrp = Convert.ToDouble(rateMrp)
                         objRateEditingDto.OriginalMrp = CDbl(CType(.Items(i).FindControl("txtOriginalMrp"), HtmlInputText).Value)
 
                         If CType(.Items(i).FindControl("txtTax"), HtmlInputText).Value.Length > 0 And CType(.Items(i).FindControl("hdnTax"), HtmlInputHidden).Value.Length > 0 Then
