@@ -117,7 +117,7 @@ Partial Class PharmacyStore_StoreRateEditing
                             Exit Sub
                         End If
 
-                        If Double.Parse(rateMrp) < Double.Parse(rateUnit) And hidMRPLessStk.Value = "N" Then
+                        If rateMrp < rateUnit And hidMRPLessStk.Value = "N" Then
                             _genFun.RunScript(Me, "ShowError('Warning','Selling rate(Batch No-" & CType(.Items(i).FindControl("lblBatchNo"), Label).Text & ") should be greater than purchase rate')", False)
                             CType(.Items(i).FindControl("txtMrp"), HtmlInputText).Focus()
                             Exit Sub
